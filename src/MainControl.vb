@@ -59,7 +59,9 @@ Public Class MainControl
     End Function
 
     Public Sub Callback_StoreLogin(ByVal userEmail As String, ByVal userToken As String)
-        Return
+        MySettings.Default.userEmail = userEmail
+        MySettings.Default.userToken = userToken
+        MySettings.Default.Save()
     End Sub
 
     Public Sub Callback_SetBrowserVisible()
@@ -67,6 +69,9 @@ Public Class MainControl
     End Sub
 
     Private Sub FillLogin()
+        If MySettings.Default.userToken <> "" Then
+            Me.WebBrowser1.Document.InvokeScript("outlook_fill_login", New String() {MySettings.Default.userEmail, MySettings.Default.userToken})
+        End If
         Me.Callback_SetBrowserVisible()
     End Sub
 
@@ -81,7 +86,7 @@ Public Class MainControl
 
 
     Public Sub Callback_ClearLoginData()
-        Return
+        Me.Callback_StoreLogin("", "")
     End Sub
 
     Public Sub Callback_ReplyToEmail(ByVal from_name As String, ByVal from_address As String, _

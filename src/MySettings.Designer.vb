@@ -20,4 +20,37 @@ Partial Friend NotInheritable Class MySettings
             Return defaultInstance
         End Get
     End Property
+
+    <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/")> _
+    Public ReadOnly Property base() As String
+        Get
+            Return CType(Me("base"), String)
+        End Get
+    End Property
+
+    <Global.System.Configuration.UserScopedSettingAttribute(), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Configuration.DefaultSettingValueAttribute("")> _
+    Public Property userEmail() As String
+        Get
+            Return CType(Me("userEmail"), String)
+        End Get
+        Set(ByVal value As String)
+            Me("userEmail") = value
+        End Set
+    End Property
+
+    <Global.System.Configuration.UserScopedSettingAttribute(), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Configuration.DefaultSettingValueAttribute("")> _
+    Public Property userToken() As String
+        Get
+            Return CType(Me("userToken"), String)
+        End Get
+        Set(ByVal value As String)
+            Me("userToken") = value
+        End Set
+    End Property
 End Class
