@@ -21,11 +21,11 @@ Public Class MainControl
     ''' </summary>
     Public Function CaptureSpecialKey(ByRef p As KBDLLHOOKSTRUCT, ByVal shiftPressed As Boolean) As Boolean
         If Me.WebBrowser1.Focused Then
-            If p.vkCode = 8 Then ' backspace
+            If p.vkCode = Keys.Back Then
                 System.Windows.Forms.SendKeys.Send("+{BS}")
                 System.Windows.Forms.SendKeys.Send("{BREAK}")
                 Return True
-            ElseIf p.vkCode = 9 Then 'one tab
+            ElseIf p.vkCode = Keys.Tab Then
                 handleTabKey(shiftPressed)
                 Return True
             Else
