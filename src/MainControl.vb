@@ -76,12 +76,7 @@ Public Class MainControl
     End Sub
 
     Public Function IsPageMain() As Boolean
-        Dim tmpWeb As HtmlElement
-        tmpWeb = Me.WebBrowser1.Document.GetElementById("outlook_main_account")
-        If tmpWeb IsNot Nothing Then
-            Return True
-        End If
-        Return False
+        Return Me.WebBrowser1.Document.GetElementById("outlook_main_account") IsNot Nothing
     End Function
 
 
