@@ -168,17 +168,17 @@ Public Class MainControl
             string_of_people &= email_owner & ";"
 
             For Each recp As Outlook.Recipient In recipients
-                If recp.Type = Microsoft.Office.Interop.Outlook.OlMailRecipientType.olTo Then
+                If recp.Type = Outlook.OlMailRecipientType.olTo Then
                     string_of_people &= recp.Address & ";"
                 End If
             Next
             For Each recp As Outlook.Recipient In recipients
-                If recp.Type = Microsoft.Office.Interop.Outlook.OlMailRecipientType.olCC Then
+                If recp.Type = Outlook.OlMailRecipientType.olCC Then
                     string_of_people &= recp.Address & ";"
                 End If
             Next
             For Each recp As Outlook.Recipient In recipients
-                If recp.Type = Microsoft.Office.Interop.Outlook.OlMailRecipientType.olBCC Then
+                If recp.Type = Outlook.OlMailRecipientType.olBCC Then
                     string_of_people &= recp.Address & ";"
                 End If
             Next
